@@ -56,7 +56,7 @@ Public Class pmXLSRanking
         If mRankValues(iIdx).rv(iLastIdx).rDate > dKey Then
             Return 0
         ElseIf mRankValues(iIdx).rv(iLastIdx).rDate = dKey Then
-            Return 0
+            Return mRankValues(iIdx).rv(iLastIdx).rValue
         Else
             'Search for next date
             For i1 As Integer = iLastIdx + 1 To mRankValues(iIdx).rv.Length - 1

@@ -1,6 +1,6 @@
 ' Stand-in for Chilkat's Zip component, which is not to be had here: only what pmXLSRanking calls.
 ' UnlockComponent is the component's licence check and stays in force: it refuses every code. OpenZip
-' and Unzip still do the real work with System.
+' and Unzip still do the real work with System.IO.Compression.
 Namespace Chilkat
 
     Public Class Zip

@@ -150,7 +150,8 @@ Public Class pmXLSRanking
             End If
             If bXLSX Then
                 'Create a temporary folder in the system's temp directory.
-                Dim sTempFilePath As String = System.IO.Path.GetTempFileName().Replace(".tmp", "")
+                Dim sTempFileName As String = System.IO.Path.GetTempFileName()
+                Dim sTempFilePath As String = sTempFileName.Replace(".tmp", "")
                 If Not System.IO.Directory.Exists(sTempFilePath) Then
                     System.IO.Directory.CreateDirectory(sTempFilePath)
                 End If
@@ -164,8 +165,10 @@ Public Class pmXLSRanking
                     Throw New Exception(String.Format(My.Resources.STR_PARAM_UNABLE_TO_LOAD, sFileName) & vbCrLf & ex.Message)
                 Finally
                     Try
-                        ' The folder is removed whether the load succeeds or fails, and delete
-                        ' errors are ignored so they do not replace the load result.
+                        ' The temp file and the folder named after it are removed whether the load
+                        ' succeeds or fails, and delete errors are ignored so they do not replace
+                        ' the load result.
+                        System.IO.File.Delete(sTempFileName)
                         System.IO.Directory.Delete(sTempFilePath, True)
                     Catch e As Exception
                         'ignore
@@ -287,7 +290,7 @@ Public Class pmXLSRanking
             WriteToQALog("**** XLSRanking RankValue for " & _
                              InstRec.Symbol & _
                              " on " & _
-                             dt.ToString("yyyyHHmm MMdd") & _
+                             dt.ToString("yyyyMMdd HHmm") & _
                              "=" & _
                              dRankValue.ToString & " on bar " & BarNumber.ToString)
             WriteToQALog("Trading Enabled=" & bAllowTrading.ToString)

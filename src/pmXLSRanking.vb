@@ -265,7 +265,7 @@ Public Class pmXLSRanking
             End If
         End If
         Dim dt As DateTime = PriceDate()
-        dRankValue = CDbl(GetSavedSymbolRanking(InstRec.Symbol, dt))
+        dRankValue = GetSavedSymbolRanking(InstRec.Symbol, dt)
         If dRankValue = 0 Then
             TradingEnabled = False
             If HighValuesAreBetter Then
@@ -278,11 +278,11 @@ Public Class pmXLSRanking
         ' value of 4 turns trading off and a value of 5 keeps it on. With low values better,
         ' values above the limit turn trading off.
         If HighValuesAreBetter Then
-            If CDbl(dRankLimit) > CDbl(dRankValue) Then
+            If dRankLimit > dRankValue Then
                 TradingEnabled = False
             End If
         Else
-            If CDbl(dRankLimit) < CDbl(dRankValue) Then
+            If dRankLimit < dRankValue Then
                 TradingEnabled = False
             End If
         End If

@@ -206,7 +206,7 @@ Public Class pmXLSRanking
         Try
             oWS = oXLSDoc.Worksheets(0)
             Dim rowscount As Integer = oWS.Rows.Count
-            Dim srValue As String = ""
+            Dim sDate As String = ""
             Dim dKey As New DateTime
             Dim sSymbol As String = ""
             Dim sValue As String = ""
@@ -215,13 +215,13 @@ Public Class pmXLSRanking
                 oCell = oWS.Cells(i, iCDateIdx)
                 ' Rows with an empty date cell, such as headers and blanks, are skipped.
                 If Not oCell.Value Is Nothing Then
-                    srValue = oCell.Value.ToString.Trim
-                    If srValue <> "" Then
+                    sDate = oCell.Value.ToString.Trim
+                    If sDate <> "" Then
                         ' A row whose date or value fails to convert, or whose symbol or value
                         ' cell is empty, is dropped without notice by the empty catches.
                         Try
                             ' CDate and CDec parse using the current culture.
-                            dKey = CDate(srValue)
+                            dKey = CDate(sDate)
                             sSymbol = oWS.Cells(i, iCSymbolIdx).Value.ToString.Trim
                             sValue = oWS.Cells(i, iCValueIdx).Value.ToString.Trim
                             Try
